@@ -285,7 +285,7 @@ Public Class Form1
                     ' This lets the preview boxes repaint while the loop is still running.
                     Application.DoEvents()
                     ' Item icons get the "item_" prefix, while gem icons are named by number only.
-                    img2.Save(SaveToBox.Text & "\item_" & _Start.ToString & ".gif", Imaging.ImageFormat.Gif)
+                    img2.Save(System.IO.Path.Combine(SaveToBox.Text, "item_" & _Start.ToString & ".gif"), Imaging.ImageFormat.Gif)
                     _Start += 1
                 Next
             ElseIf lvitem.Text.Contains("gemicons") Then
@@ -336,7 +336,7 @@ Public Class Form1
                     g.DrawImage(img2, 0, 0, 40, 40)
                     mypic.Image = img3
                     Application.DoEvents()
-                    img3.Save(SaveToBox.Text & "\" & _Start.ToString & ".gif", Imaging.ImageFormat.Gif)
+                    img3.Save(System.IO.Path.Combine(SaveToBox.Text, _Start.ToString & ".gif"), Imaging.ImageFormat.Gif)
                     _Start += 1
                 Next
             End If

@@ -343,8 +343,8 @@ namespace IconExtract
 			
 			// Add new Node to TreeView
 			var root = new TreeNode();
-			// With no backslash, LastIndexOf gives -1 and the whole name is kept.
-			root.Text = fname.Substring(fname.LastIndexOf('\\')+1);
+			// With no separator, LastIndexOf gives -1 and the whole name is kept.
+			root.Text = fname.Substring(fname.LastIndexOf(Path.DirectorySeparatorChar)+1);
 			root.ToolTipText = fname;
 			root.ImageKey = "folder";
 			root.Tag = sprites;
