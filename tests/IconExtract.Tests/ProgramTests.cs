@@ -80,7 +80,7 @@ namespace IconExtract
 
 		static string IcoFile()
 		{
-			var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".ico");
+			var path = Path.Combine(Path.GetTempPath(), "IconExtract.Tests.ico");
 			File.WriteAllBytes(path, Ico(PaletteFrame(), ArgbFrame(), PngFrame()));
 			return path;
 		}
