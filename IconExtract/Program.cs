@@ -63,6 +63,21 @@ namespace IconExtract
 			
 			return Color.FromArgb(alp, (int)r,(int)g,(int)b); // AARRGGBB
 		}
+		
+		// Read Color from B+G+R bytes (24 bits) or from a word of 5-bit R+G+B (16 bits)
+		public static System.Drawing.Color ReadRgb(System.IO.BinaryReader self, int bits)
+		{
+			if (bits == 16)
+			{
+				// Each 5-bit value is scaled from 0-31 to 0-255.
+				int v = self.ReadUInt16();
+				return Color.FromArgb((v >> 10 & 31) * 255 / 31, (v >> 5 & 31) * 255 / 31, (v & 31) * 255 / 31);
+			}
+			var b = self.ReadByte(); // BB
+			var g = self.ReadByte(); // GG
+			var r = self.ReadByte(); // RR
+			return Color.FromArgb((int)r,(int)g,(int)b);
+		}
 
 		// Convert to full transparent color
 		public static System.Drawing.Color Mask(ref System.Drawing.Color self)
@@ -207,9 +222,9 @@ namespace IconExtract
 			long remaining = data.BaseStream.Length - data.BaseStream.Position;
 			// Each palette entry takes 4 bytes. For example 4 bits gives 16 entries and 64 bytes.
 			long paletteBytes = bits <= 8 ? (4L << bits) : 0L;
-			// Above 8 bits, each pixel is read as 4 bytes whatever the stated depth. For example
-			// width 16 at 32 bits gives 64 bytes per row.
-			long rowBytes = bits <= 8 ? 4L * (((long)width * bits + 31) / 32) : 4L * width;
+			// Rows are padded to whole 4-byte words. For example width 16 at 32 bits gives 64
+			// bytes per row, and width 2 at 24 bits gives 8.
+			long rowBytes = 4L * (((long)width * bits + 31) / 32);
 			// Compares by division so height times rowBytes cannot overflow. rowBytes is never
 			// zero here because width is checked first. width must fit in int for the casts below.
 			if (
@@ -259,14 +274,18 @@ namespace IconExtract
 			{
 				// If bits>8:
 				//  There are no extra color palette
-				//  Each pixel describes 4 bytes BGRA
+				//  Each pixel describes 4 bytes BGRA (32 bits), 3 bytes BGR (24) or 5-bit RGB (16)
 				bm = new Bitmap((int)width, (int)height);
 				
-				// Each pixel is 4 bytes in BGRA order, bottom row first, and its alpha is kept. No
-				// AND mask is read for these frames.
+				// Rows come bottom row first, each padded to rowBytes, and a 32-bit pixel keeps its
+				// alpha. No AND mask is read for these frames.
 				for (int j = (int)(height-1); j >= 0; j--)
+				{
+					var rowEnd = data.BaseStream.Position + rowBytes;
 					for (int i = 0; i < (int)(width); i++)
-						bm.SetPixel(i,j,ReadArgb(data, true));
+						bm.SetPixel(i,j,bits == 32 ? ReadArgb(data, true) : ReadRgb(data, bits));
+					data.BaseStream.Position = rowEnd;
+				}
 			}
 			
 			return bm;
@@ -311,7 +330,9 @@ namespace IconExtract
 					// the Bitmap lives.
 					var b = new Bitmap(new System.IO.MemoryStream(bmp),true);
 					b.Tag="png";
-					b.MakeTransparent();
+					// A PNG that carries alpha keeps it; only one without alpha takes its lower left
+					// color as transparent.
+					if (!Image.IsAlphaPixelFormat(b.PixelFormat)) b.MakeTransparent();
 					res.Add(b);
 				}
 				else throw new Exception(string.Format("Incorrect frame header=0x{0:X8} Offset=0x{1}",header,entry.Offset));
@@ -325,15 +346,17 @@ namespace IconExtract
 		{
 			List<Bitmap> sprites;
 			
-			var reader = new BinaryReader(File.OpenRead(fname));
+			BinaryReader reader = null;
 			
 			try
 			{
+				// A file that cannot be opened is reported like one that cannot be read.
+				reader = new BinaryReader(File.OpenRead(fname));
 				sprites = IconExtractFrames(reader);
 			}
 			catch (Exception ex)
 			{
-				reader.Close();
+				if (reader != null) reader.Close();
 				MessageBox.Show(string.Format("File \"{0}\" open error: {1}",fname,ex.Message),"Error",MessageBoxButtons.OK,MessageBoxIcon.Error);
 				return;
 			}
@@ -409,6 +432,36 @@ namespace IconExtract
 			return res;
 		}
 		
+		// Save a frame in the chosen format. GDI+ has no icon encoder, so an icon is written as an
+		// ICO header with one entry that holds the frame as PNG.
+		public static void SaveFrame(Bitmap frame, string fname, System.Drawing.Imaging.ImageFormat fmt)
+		{
+			if (!fmt.Equals(System.Drawing.Imaging.ImageFormat.Icon))
+			{
+				frame.Save(fname, fmt);
+				return;
+			}
+			
+			var png = new MemoryStream();
+			frame.Save(png, System.Drawing.Imaging.ImageFormat.Png);
+			
+			using (var w = new BinaryWriter(File.Create(fname)))
+			{
+				w.Write((ushort)ICO_HEADER_RESERVE);
+				w.Write((ushort)ICO_HEADER_TYPE);
+				w.Write((ushort)1);
+				w.Write((byte)frame.Width); // 0 if width=256
+				w.Write((byte)frame.Height); // 0 if height=256
+				w.Write((byte)0); // colors
+				w.Write((byte)0); // reserved
+				w.Write((ushort)1); // planes
+				w.Write((ushort)32); // bits per pixel
+				w.Write((uint)png.Length);
+				w.Write((uint)(ICO_HEADER_SIZE + ICO_ENTRY_SIZE));
+				w.Write(png.ToArray());
+			}
+		}
+		
 		// Events
 		
 		// Clear TreeView event
@@ -439,7 +492,7 @@ namespace IconExtract
 					for (int j = 0; j < 16; j++)
 					{
 						Color col = !(((i & 1) == 1) ^ ((j & 1) == 1)) ? Color.White : Color.LightGray;
-						gr.FillRectangle(new SolidBrush(col), 16*i, 16*j, 16, 16);
+						using (var brush = new SolidBrush(col)) gr.FillRectangle(brush, 16*i, 16*j, 16, 16);
 					}
 				}
 				
@@ -481,7 +534,8 @@ namespace IconExtract
 		{
 			var drag = e.Data.GetData(DataFormats.FileDrop) as string[];
 			
-			foreach (var fname in drag) OpenSourceFile(fname);
+			// Data that holds no files gives null and opens nothing.
+			if (drag != null) foreach (var fname in drag) OpenSourceFile(fname);
 		}
 		
 		// Browse open dialog
@@ -510,7 +564,7 @@ namespace IconExtract
 			if (!string.IsNullOrEmpty(fmt.Item1))
 			{
 				var frame = Sources.SelectedNode.Tag as Bitmap;
-				frame.Save(fmt.Item1, fmt.Item2);
+				SaveFrame(frame, fmt.Item1, fmt.Item2);
 			}
 		}
 		
@@ -527,7 +581,7 @@ namespace IconExtract
 					var frame = node.Tag as Bitmap;
 					// Adds the node text before the extension. For example out.png becomes
 					// out_frame0_16x16.png.
-					frame.Save(fmt.Item1.Insert(fmt.Item1.LastIndexOf('.'),"_"+node.Text),fmt.Item2);
+					SaveFrame(frame, fmt.Item1.Insert(fmt.Item1.LastIndexOf('.'),"_"+node.Text),fmt.Item2);
 				}
 			}
 		}

@@ -82,9 +82,9 @@ Public Class Form1
     End Function
 
     Private Sub LoadTGAButton_Click(sender As Object, e As EventArgs) Handles LoadTGAButton.Click
-        ' Only the root folder is checked here; the files are read from its uifiles\default
-        ' subfolder.
-        If System.IO.Directory.Exists(LoadFromBox.Text) Then
+        ' The files are read from the uifiles\default subfolder of the root, so that is the folder
+        ' checked.
+        If System.IO.Directory.Exists(LoadFromBox.Text + uiFolder) Then
             FoundList.Items.Clear()
             Dim tgalist As New System.IO.DirectoryInfo(LoadFromBox.Text + uiFolder)
             For Each tgafile In tgalist.GetFiles("*.tga")
@@ -189,8 +189,10 @@ Public Class Form1
             End If
 
         End If
-        ' The preview shows the most recently selected sheet.
+        ' The preview shows the most recently selected sheet. The sheet it replaces is disposed.
+        Dim previous As Image = picsource.Image
         picsource.Image = TargaImage.LoadTargaImage(LoadFromBox.Text & "\uifiles\default\" & _FoundListSelected.Last.Value.Text & ".tga")
+        If previous IsNot Nothing Then previous.Dispose()
 
     End Sub
 
@@ -226,7 +228,9 @@ Public Class Form1
             End If
 
         End If
+        Dim previous As Image = picsource.Image
         picsource.Image = TargaImage.LoadTargaImage(LoadFromBox.Text & "\uifiles\default\" & _ProcessListSelected.Last.Value.Text & ".tga")
+        If previous IsNot Nothing Then previous.Dispose()
 
     End Sub
 
@@ -246,6 +250,7 @@ Public Class Form1
         End If
         For Each lvitem As ListViewItem In ProcessList.Items
             img = TargaImage.LoadTargaImage(LoadFromBox.Text & "\uifiles\default\" & lvitem.Text & ".tga")
+            If picsource.Image IsNot Nothing Then picsource.Image.Dispose()
             picsource.Image = img
             If lvitem.Text.Contains("dragitem") Then
                 ' The sheet number follows the 8-character "dragitem" prefix, so Mid from position
@@ -278,6 +283,7 @@ Public Class Form1
                             top = (r - 30 - 1) * 40
                     End Select
                     img2 = Copy(img, New Rectangle(left, top, 40, 40))
+                    If mypic.Image IsNot Nothing Then mypic.Image.Dispose()
                     mypic.Image = img2
                     ' The colour at pixel (1,1) is taken as the background, and every pixel of
                     ' that colour in the icon becomes transparent.
@@ -334,6 +340,9 @@ Public Class Form1
                     img3 = New Bitmap(40, 40)
                     g = Graphics.FromImage(TryCast(img3, Image))
                     g.DrawImage(img2, 0, 0, 40, 40)
+                    g.Dispose()
+                    img2.Dispose()
+                    If mypic.Image IsNot Nothing Then mypic.Image.Dispose()
                     mypic.Image = img3
                     Application.DoEvents()
                     img3.Save(System.IO.Path.Combine(SaveToBox.Text, _Start.ToString & ".gif"), Imaging.ImageFormat.Gif)

@@ -73,6 +73,12 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub LoadListsDragitemAndGemiconsSheetsSorted()
+        ' A root without uifiles\default lists nothing.
+        Find(Of TextBox)("LoadFromBox").Text = Path.Combine(_Root, "uifiles")
+        Click("LoadTGAButton")
+        Assert.Empty(Names("FoundList"))
+
+        Find(Of TextBox)("LoadFromBox").Text = _Root
         Click("LoadTGAButton")
 
         Assert.Equal({"dragitem1", "dragitem2", "gemicons1"}, Names("FoundList"))

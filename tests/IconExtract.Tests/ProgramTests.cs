@@ -71,6 +71,18 @@ namespace IconExtract
 			return Bmp(1, 2, 32, Color.FromArgb(128, 10, 20, 30).ToArgb(), Color.FromArgb(255, 40, 50, 60).ToArgb());
 		}
 
+		// 2x1 frames: at 24 bits the pixels 1,2,3 and 4,5,6 as B,G,R bytes and 2 bytes of row
+		// padding, at 16 bits white and red in 5 bits each.
+		static byte[] RgbFrame()
+		{
+			return Bmp(2, 1, 24, 0x06010203, 0x0405);
+		}
+
+		static byte[] Rgb16Frame()
+		{
+			return Bmp(2, 1, 16, 0x7C007FFF);
+		}
+
 		static byte[] PngFrame()
 		{
 			var ms = new MemoryStream();
@@ -95,11 +107,14 @@ namespace IconExtract
 			Program.SaveAll = new Button();
 		}
 
-		[Fact]
-		public void StartOpensTheWindow()
+		// A missing file shows its error and leaves the program running.
+		[Theory]
+		[InlineData("[REDIRECTIOMODE]")]
+		[InlineData("missing.ico")]
+		public void StartOpensTheWindow(string argument)
 		{
 			var exe = typeof(Program).Assembly.Location;
-			var process = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" [REDIRECTIOMODE]") { UseShellExecute = false });
+			var process = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" " + argument) { UseShellExecute = false });
 			try
 			{
 				// A missing resource or control fails before Application.Run and ends the process.
@@ -112,11 +127,11 @@ namespace IconExtract
 		}
 
 		[Fact]
-		public void ExtractsPaletteArgbAndPngFrames()
+		public void ExtractsPaletteArgbRgbAndPngFrames()
 		{
-			var frames = Program.IconExtractFrames(new BinaryReader(new MemoryStream(Ico(PaletteFrame(), ArgbFrame(), PngFrame()))));
+			var frames = Program.IconExtractFrames(new BinaryReader(new MemoryStream(Ico(PaletteFrame(), ArgbFrame(), PngFrame(), RgbFrame(), Rgb16Frame()))));
 
-			Assert.Equal(3, frames.Count);
+			Assert.Equal(5, frames.Count);
 			var pal = frames[0];
 			Assert.Equal("bmp", pal.Tag);
 			Assert.Equal(Color.Blue.ToArgb(), pal.GetPixel(0, 0).ToArgb());
@@ -131,6 +146,28 @@ namespace IconExtract
 
 			Assert.Equal("png", frames[2].Tag);
 			Assert.Equal(new Size(3, 3), frames[2].Size);
+
+			Assert.Equal(Color.FromArgb(1, 2, 3), frames[3].GetPixel(0, 0));
+			Assert.Equal(Color.FromArgb(4, 5, 6), frames[3].GetPixel(1, 0));
+			Assert.Equal(Color.White.ToArgb(), frames[4].GetPixel(0, 0).ToArgb());
+			Assert.Equal(Color.Red.ToArgb(), frames[4].GetPixel(1, 0).ToArgb());
+		}
+
+		[Fact]
+		public void SavesIconAsIcoFile()
+		{
+			var frame = new Bitmap(2, 3);
+			frame.SetPixel(1, 0, Color.Red);
+			var path = Path.Combine(Path.GetTempPath(), "IconExtract.Tests.saved.ico");
+
+			Program.SaveFrame(frame, path, System.Drawing.Imaging.ImageFormat.Icon);
+
+			using (var reader = new BinaryReader(File.OpenRead(path)))
+			{
+				var saved = Assert.Single(Program.IconExtractFrames(reader));
+				Assert.Equal(new Size(2, 3), saved.Size);
+				Assert.Equal(Color.Red.ToArgb(), saved.GetPixel(1, 0).ToArgb());
+			}
 		}
 
 		public static IEnumerable<object[]> BadFiles()
