@@ -58,10 +58,10 @@ namespace IconExtract
 			var a = self.ReadByte(); // AA
 			
 			int alp;
-			if (alpha) alp=(int)a;
+			if (alpha) alp=a;
 			else alp = 255;
 			
-			return Color.FromArgb(alp, (int)r,(int)g,(int)b); // AARRGGBB
+			return Color.FromArgb(alp, r, g, b); // AARRGGBB
 		}
 		
 		// Read Color from B+G+R bytes (24 bits) or from a word of 5-bit R+G+B (16 bits)
@@ -76,13 +76,13 @@ namespace IconExtract
 			var b = self.ReadByte(); // BB
 			var g = self.ReadByte(); // GG
 			var r = self.ReadByte(); // RR
-			return Color.FromArgb((int)r,(int)g,(int)b);
+			return Color.FromArgb(r, g, b);
 		}
 
 		// Convert to full transparent color
-		public static System.Drawing.Color Mask(ref System.Drawing.Color self)
+		public static System.Drawing.Color Mask(System.Drawing.Color self)
 		{
-			return Color.FromArgb(0, (int)self.R, (int)self.G, (int)self.B);
+			return Color.FromArgb(0, self.R, self.G, self.B);
 		}
 		
 		// Read all entries from ICO and separate it
@@ -91,7 +91,7 @@ namespace IconExtract
 			// Check the file for length errors
 			var length = data.BaseStream.Length;
 			// Even an empty icon must be longer than one header plus one entry, 22 bytes.
-			if (length <= (long)(ICO_HEADER_SIZE + ICO_ENTRY_SIZE))
+			if (length <= ICO_HEADER_SIZE + ICO_ENTRY_SIZE)
 			{
 				throw new Exception(string.Format("Invalid file length={0}.",length));
 			}
@@ -242,7 +242,7 @@ namespace IconExtract
 				Color[] palette = new Color[1 << bits];
 				for (int i = 0; i < palette.Length; i++) palette[i] = ReadArgb(data);
 				
-				bm = ExtractBitmap(data, (int)width, (int)height, (int)bits, palette);
+				bm = ExtractBitmap(data, (int)width, (int)height, bits, palette);
 				
 				// Also Bitmaps with bits<=8 have an additional mask data, more info here: https://en.wikipedia.org/wiki/BMP_file_format#ICO_file_format
 				// If present, we have to read it and mask result bitmap
@@ -262,8 +262,7 @@ namespace IconExtract
 							{
 								if (mask.GetPixel(i,j).A == 0)
 								{
-									Color pix = bm.GetPixel(i,j);
-									bm.SetPixel(i, j, Mask(ref pix));
+									bm.SetPixel(i, j, Mask(bm.GetPixel(i,j)));
 								}
 							}
 						}
