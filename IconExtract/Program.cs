@@ -29,7 +29,8 @@ namespace IconExtract
 		public const int BMP_INFO_SIZE=40;
 		public const int BMP_HEADER_ID=40;
 		
-		public const int PNG_HEADER_ID=1196314761;
+		// The PNG signature bytes 0x89 "PNG" read as a little-endian UInt32.
+		public const int PNG_HEADER_ID=0x474E5089;
 		
 		public static Form MainForm;
 		public static TreeView Sources;
@@ -48,14 +49,14 @@ namespace IconExtract
 		}
 		
 		// Read Color from Alpha[optional]+B+G+R bytes
-		public static System.Drawing.Color ReadArgb(System.IO.BinaryReader self, bool alpha = false)
+		public static System.Drawing.Color ReadArgb(System.IO.BinaryReader reader, bool alpha = false)
 		{
 			// Always consumes 4 bytes, because palette entries carry a fourth byte even when alpha
 			// is ignored.
-			var b = self.ReadByte(); // BB
-			var g = self.ReadByte(); // GG
-			var r = self.ReadByte(); // RR
-			var a = self.ReadByte(); // AA
+			var b = reader.ReadByte(); // BB
+			var g = reader.ReadByte(); // GG
+			var r = reader.ReadByte(); // RR
+			var a = reader.ReadByte(); // AA
 			
 			int alp;
 			if (alpha) alp=a;
@@ -65,24 +66,24 @@ namespace IconExtract
 		}
 		
 		// Read Color from B+G+R bytes (24 bits) or from a word of 5-bit R+G+B (16 bits)
-		public static System.Drawing.Color ReadRgb(System.IO.BinaryReader self, int bits)
+		public static System.Drawing.Color ReadRgb(System.IO.BinaryReader reader, int bits)
 		{
 			if (bits == 16)
 			{
 				// Each 5-bit value is scaled from 0-31 to 0-255.
-				int v = self.ReadUInt16();
+				int v = reader.ReadUInt16();
 				return Color.FromArgb((v >> 10 & 31) * 255 / 31, (v >> 5 & 31) * 255 / 31, (v & 31) * 255 / 31);
 			}
-			var b = self.ReadByte(); // BB
-			var g = self.ReadByte(); // GG
-			var r = self.ReadByte(); // RR
+			var b = reader.ReadByte(); // BB
+			var g = reader.ReadByte(); // GG
+			var r = reader.ReadByte(); // RR
 			return Color.FromArgb(r, g, b);
 		}
 
 		// Convert to full transparent color
-		public static System.Drawing.Color Mask(System.Drawing.Color self)
+		public static System.Drawing.Color Mask(System.Drawing.Color color)
 		{
-			return Color.FromArgb(0, self.R, self.G, self.B);
+			return Color.FromArgb(0, color.R, color.G, color.B);
 		}
 		
 		// Read all entries from ICO and separate it
@@ -320,14 +321,14 @@ namespace IconExtract
 				}
 				else if (header == PNG_HEADER_ID)
 				{
-					var bmp = new byte[(int)entry.Size];
+					var png = new byte[(int)entry.Size];
 					// Rewinds because the four bytes just read belong to the PNG data itself.
 					data.BaseStream.Position = entry.Offset;
-					data.Read(bmp, 0, (int)entry.Size);
+					data.Read(png, 0, (int)entry.Size);
 					
 					// The MemoryStream is not disposed, since GDI+ may read from it for as long as
 					// the Bitmap lives.
-					var b = new Bitmap(new System.IO.MemoryStream(bmp),true);
+					var b = new Bitmap(new System.IO.MemoryStream(png),true);
 					b.Tag="png";
 					// A PNG that carries alpha keeps it; only one without alpha takes its lower left
 					// color as transparent.
@@ -500,15 +501,15 @@ namespace IconExtract
 				// on both sides.
 				gr.DrawImage(frame, (bmp.Width - frame.Width)/2, (bmp.Height - frame.Height)/2);
 				
-				var bim = ImageView.Image;
+				var previous = ImageView.Image;
 				// The new image is set before the old one is disposed, so the PictureBox never
 				// shows a disposed image. The clone outlives bmp, which is disposed below.
 				ImageView.Image = bmp.Clone() as Bitmap;
 				
-				if (bim != null) 
+				if (previous != null) 
 				{
-					bim.Dispose();
-					bim = null;
+					previous.Dispose();
+					previous = null;
 				}
 				
 				gr.Dispose();
@@ -557,22 +558,22 @@ namespace IconExtract
 		// Save current image
 		public static void SaveCurrentClick(object sender, EventArgs e)
 		{
-			var fmt = FrameSaveDialog();
+			var target = FrameSaveDialog();
 			
 			// An empty name means the dialog was cancelled.
-			if (!string.IsNullOrEmpty(fmt.Item1))
+			if (!string.IsNullOrEmpty(target.Item1))
 			{
 				var frame = Sources.SelectedNode.Tag as Bitmap;
-				SaveFrame(frame, fmt.Item1, fmt.Item2);
+				SaveFrame(frame, target.Item1, target.Item2);
 			}
 		}
 		
 		// Save all images of selected source node
 		public static void SaveAllClick(object sender, EventArgs e)
 		{
-			var fmt = FrameSaveDialog();
+			var target = FrameSaveDialog();
 			
-			if (!string.IsNullOrEmpty(fmt.Item1))
+			if (!string.IsNullOrEmpty(target.Item1))
 			{
 				var nodes = Sources.SelectedNode.Nodes;
 				foreach(TreeNode node in nodes)
@@ -580,7 +581,7 @@ namespace IconExtract
 					var frame = node.Tag as Bitmap;
 					// Adds the node text before the extension. For example out.png becomes
 					// out_frame0_16x16.png.
-					SaveFrame(frame, fmt.Item1.Insert(fmt.Item1.LastIndexOf('.'),"_"+node.Text),fmt.Item2);
+					SaveFrame(frame, target.Item1.Insert(target.Item1.LastIndexOf('.'),"_"+node.Text),target.Item2);
 				}
 			}
 		}
