@@ -22,7 +22,7 @@ Public Class Form1
     Private Function CreateTransparentImage1(ByRef img As Bitmap) As Bitmap
 
         Dim newimg As New Bitmap(img.Width, img.Height, PixelFormat.Format8bppIndexed)
-        Dim newpalgyr As ColorPalette = newimg.Palette
+        Dim newpal As ColorPalette = newimg.Palette
         Dim c As Color
         Dim bmd As BitmapData
         Dim bmds As BitmapData
@@ -32,14 +32,14 @@ Public Class Form1
         'Copy palette, and add "alpha" to them
         For Each c In cp.Entries
             'default to existing palette
-            newpalgyr.Entries(i) = Color.FromArgb(255, c)
+            newpal.Entries(i) = Color.FromArgb(255, c)
             i += 1
         Next
         'Set transparent value(s)
-        newpalgyr.Entries(CurrentEntry) = Color.FromArgb(0, cp.Entries(CurrentEntry))
+        newpal.Entries(CurrentEntry) = Color.FromArgb(0, cp.Entries(CurrentEntry))
         ' Palette returns a copy, so the edited palette only takes effect once it is assigned
         ' back.
-        newimg.Palette = newpalgyr
+        newimg.Palette = newpal
 
         bmds = img.LockBits(New Rectangle(0, 0, img.Width, img.Height), ImageLockMode.ReadOnly, img.PixelFormat)
         bmd = newimg.LockBits(New Rectangle(0, 0, newimg.Width, newimg.Height), ImageLockMode.WriteOnly, newimg.PixelFormat)
@@ -175,9 +175,9 @@ Public Class Form1
                         If Not lstview.SelectedItems.Contains(ll.Value) Then
                             ' The next node is saved before Remove, because a removed node no
                             ' longer links into the list.
-                            Dim _ll As LinkedListNode(Of ListViewItem) = ll.Next
+                            Dim nextNode As LinkedListNode(Of ListViewItem) = ll.Next
                             _FoundListSelected.Remove(ll)
-                            ll = _ll
+                            ll = nextNode
                         Else
                             ll = ll.Next
                         End If
@@ -214,9 +214,9 @@ Public Class Form1
                     Dim ll As LinkedListNode(Of ListViewItem) = _ProcessListSelected.First
                     While ll IsNot _ProcessListSelected.Last
                         If Not lstview.SelectedItems.Contains(ll.Value) Then
-                            Dim _ll As LinkedListNode(Of ListViewItem) = ll.Next
+                            Dim nextNode As LinkedListNode(Of ListViewItem) = ll.Next
                             _ProcessListSelected.Remove(ll)
-                            ll = _ll
+                            ll = nextNode
                         Else
                             ll = ll.Next
                         End If
@@ -242,7 +242,7 @@ Public Class Form1
         Dim img As Bitmap
         Dim img2, img3 As Bitmap
         Dim g As Graphics
-        Dim _Start, _Type As Integer
+        Dim _Start As Integer
 
         If ProcessList.Items.Count = 0 Then
             MsgBox("Nothing to process!", MsgBoxStyle.OkOnly, "Empty list")
@@ -338,7 +338,7 @@ Public Class Form1
                     img2 = Copy(img, New Rectangle(left, top, 24, 24))
                     ' Gems are scaled from 24x24 up to 40x40 so they match the item icon size.
                     img3 = New Bitmap(40, 40)
-                    g = Graphics.FromImage(TryCast(img3, Image))
+                    g = Graphics.FromImage(img3)
                     g.DrawImage(img2, 0, 0, 40, 40)
                     g.Dispose()
                     img2.Dispose()
