@@ -191,7 +191,7 @@ Public Class Form1
         End If
         ' The preview shows the most recently selected sheet. The sheet it replaces is disposed.
         Dim previous As Image = picsource.Image
-        picsource.Image = TargaImage.LoadTargaImage(LoadFromBox.Text & "\uifiles\default\" & _FoundListSelected.Last.Value.Text & ".tga")
+        picsource.Image = TargaImage.LoadTargaImage(LoadFromBox.Text & uiFolder & "\" & _FoundListSelected.Last.Value.Text & ".tga")
         If previous IsNot Nothing Then previous.Dispose()
 
     End Sub
@@ -229,7 +229,7 @@ Public Class Form1
 
         End If
         Dim previous As Image = picsource.Image
-        picsource.Image = TargaImage.LoadTargaImage(LoadFromBox.Text & "\uifiles\default\" & _ProcessListSelected.Last.Value.Text & ".tga")
+        picsource.Image = TargaImage.LoadTargaImage(LoadFromBox.Text & uiFolder & "\" & _ProcessListSelected.Last.Value.Text & ".tga")
         If previous IsNot Nothing Then previous.Dispose()
 
     End Sub
@@ -249,7 +249,7 @@ Public Class Form1
             Exit Sub
         End If
         For Each lvitem As ListViewItem In ProcessList.Items
-            img = TargaImage.LoadTargaImage(LoadFromBox.Text & "\uifiles\default\" & lvitem.Text & ".tga")
+            img = TargaImage.LoadTargaImage(LoadFromBox.Text & uiFolder & "\" & lvitem.Text & ".tga")
             If picsource.Image IsNot Nothing Then picsource.Image.Dispose()
             picsource.Image = img
             If lvitem.Text.Contains("dragitem") Then
